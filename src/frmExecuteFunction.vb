@@ -69,8 +69,7 @@ Public Class frmExecuteFunction
         cmdStart.Text = My.Resources.R001_Yes
         cmdStop.Text = My.Resources.R002_No
 
-        ' This is the only place that sets visibility. Later changes to mdlbooAbortable only
-        ' affect how the close box behaves.
+        ' The button shows while running only when abortable. mdlCompleted shows it as OK.
         cmdCancel.Visible = mdlbooAbortable
 
         Panel2.Dock = DockStyle.Fill
@@ -263,6 +262,7 @@ Public Class frmExecuteFunction
     ''' </summary>
     Public Sub mdlCompleted()
         cmdCancel.Text = My.Resources.R003_OK
+        cmdCancel.Visible = True
         pgbBytes.ForeColor = Color.Lime
         pgbFiles.ForeColor = Color.Lime
         mdlbooAbortable = True
