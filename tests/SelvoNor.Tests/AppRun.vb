@@ -27,7 +27,7 @@ Public Class AppRun
     ''' <summary>Makes files on the devices, each holding its own path; a name ending in / is a folder.</summary>
     Public Sub Device(ParamArray names() As String)
         For Each name As String In names
-            Dim p As String = Path.Combine(Root, "devices", name)
+            Dim p As String = DevicePath(name)
             Directory.CreateDirectory(Path.GetDirectoryName(p))
             If Not name.EndsWith("/") Then File.WriteAllText(p, name)
         Next
