@@ -66,12 +66,20 @@ Public Class AppRun
 
     ''' <summary>Clicks the shown button whose text is given, once it shows.</summary>
     Public Shared Sub Click(text As String)
-        Dim info As New ProcessStartInfo("timeout", "30 xdotool search --sync --onlyvisible --name '^" & text & "$' mousemove --window %1 10 10 click 1")
-        info.UseShellExecute = False
-        Dim xdotool As Process = Process.Start(info)
-        xdotool.WaitForExit()
-        Assert.True(xdotool.ExitCode = 0, "no button " & text)
+        XDoTool("search --sync --onlyvisible --name '^" & text & "$' mousemove --window %1 10 10 click 1")
     End Sub
+
+    ''' <summary>Runs xdotool on the display of the run, waiting at most 30 seconds, and gives what it printed.</summary>
+    Public Shared Function XDoTool(command As String) As String
+        Dim info As New ProcessStartInfo("timeout", "30 xdotool " & command)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        Dim tool As Process = Process.Start(info)
+        Dim output As String = tool.StandardOutput.ReadToEnd()
+        tool.WaitForExit()
+        Assert.True(tool.ExitCode = 0, "xdotool " & command)
+        Return output
+    End Function
 
     ''' <summary>A run that a failed test left waiting is ended with it.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -118,6 +118,21 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub TheWindowOpensWhereItWasLeftTheRunBefore()
+        T.Device("Phone/DCIM/")
+        Dim args() As String = {"/C:CF", "/D:PC\Phone\DCIM", "/A:New", "/M"}
+        Dim p As Process = T.Start(args)
+        AppRun.XDoTool("search --sync --onlyvisible --name ' Ver' windowmove %1 60 45")
+        AppRun.Click("No")
+        Assert.Equal(255, AppRun.Finish(p))
+
+        p = T.Start(args)
+        Assert.Contains("Position: 60,45 ", AppRun.XDoTool("search --sync --onlyvisible --name ' Ver' getwindowgeometry %1"))
+        AppRun.Click("No")
+        Assert.Equal(255, AppRun.Finish(p))
+    End Sub
+
+    <Fact>
     Public Sub WithBAbortAnsweredYesStopsBetweenFilesAndLeavesTheRest()
         T.Device(Enumerable.Range(10, 30).Select(Function(n) "Phone/Many/f" & n & ".txt").ToArray())
         Dim p As Process = T.Start("/C:DL", "/D:PC\Phone\Many\*", "/A:" & T.Pc & "\<BASE_NAME>.<BASE_EXT>", "/B")
