@@ -487,9 +487,10 @@ Public Class frmExecuteFunction
                         ' destination of the upload. A failed lookup ends with exit code 3.
                         If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile, strTargetDevice, strObjId, bytWork, strErrMsg) Then
                             If mdlSelvoNorLib.MtpEx_UploadFile(Me, strObjId, strTargetFile, strSrcFile, strErrMsg) = True Then
-                                ' Here only mdlbooAbort is checked, so any abort still set after
-                                ' the upload ends the task.
-                                If mdlbooAbort = True Then
+                                ' As in download, a confirmed abort during the transfer is acted
+                                ' on after the call returns; one not yet confirmed is asked before
+                                ' the next file.
+                                If mdlbooAbort = True And mdlbooAbortCommit = True Then
                                     Throw New Exception(My.Resources.R116_Aborted)
                                 End If
                             Else

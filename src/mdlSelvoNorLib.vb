@@ -327,6 +327,8 @@ Module mdlSelvoNorLib
         For i As Integer = 1 To objPathList.Count
             MtpGetObjects(strParentId, pstrWorkFile)
             strParentId = ""
+            ' On the last step the folder is already found, so an empty listing is no error.
+            If i = objPathList.Count Then strParentId = "OK"
             enmState = MtpGetStatus(lngHResult, lngTransferredBytes, lngTotalBytes, strMessage)
 
             If enmState = ENUM_STATE.STATE_Success Then
@@ -356,8 +358,7 @@ Module mdlSelvoNorLib
                         End If
                     Loop
                 End Using
-                ' An empty id means a segment was not found, or the last listing returned no lines
-                ' at all.
+                ' An empty id means a segment was not found.
                 If strParentId.Equals("") Then
                     pstrErrorMessage = My.Resources.R022_FolderNotFound
                     Exit For
@@ -486,8 +487,10 @@ Module mdlSelvoNorLib
             End If
 
         Catch ex As Exception
-            ' Exceptions from Invoke or the status calls are swallowed here. The result is False
-            ' and pstrErrorMessage is not set.
+            ' An exception from Invoke or the status calls stops the native upload and is
+            ' reported through pstrErrorMessage.
+            MtpAbort()
+            pstrErrorMessage = ex.Message
             booReturn = False
         Finally
 
@@ -594,6 +597,8 @@ Module mdlSelvoNorLib
             End If
 
         Catch ex As Exception
+            MtpAbort()
+            pstrErrorMessage = ex.Message
             booReturn = False
         Finally
 
