@@ -327,7 +327,8 @@ Module mdlSelvoNorLib
         For i As Integer = 1 To objPathList.Count
             MtpGetObjects(strParentId, pstrWorkFile)
             strParentId = ""
-            ' On the last step the folder is already found, so an empty listing is no error.
+            ' On the last step the folder is already found. "OK" stops the empty-parent check
+            ' below from reporting it as missing when it has no children.
             If i = objPathList.Count Then strParentId = "OK"
             enmState = MtpGetStatus(lngHResult, lngTransferredBytes, lngTotalBytes, strMessage)
 
@@ -336,11 +337,9 @@ Module mdlSelvoNorLib
                     Do While Not objReader.EndOfStream
                         strLine = objReader.ReadLine()
                         objRecord = Split(strLine, vbTab)
-                        ' On the last step every line is a candidate. "OK" stops the empty-parent
-                        ' check below from reporting the folder as missing.
+                        ' On the last step every line is a candidate.
                         If i = objPathList.Count Then
                             '最後のフォルダの場合
-                            strParentId = "OK"
                             If (Not pbooFolder) And objRecord(1).Equals("FOLDER") Then Continue Do
                             If (Not pbooFile) And objRecord(1).Equals("FILE") Then Continue Do
 
