@@ -106,7 +106,7 @@ Public Class frmExecuteFunction
     ''' Declining the confirmation ends with exit code -1 and runs no task.
     ''' </summary>
     Private Sub cmdStop_Click(sender As Object, e As EventArgs) Handles cmdStop.Click
-        Environment.ExitCode = -1
+        Environment.ExitCode = PUB_EXIT_CODE.mCancel
         Call mdlCloseAction()
     End Sub
 
@@ -304,7 +304,7 @@ Public Class frmExecuteFunction
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
                                                      strTargetDevice, strWork, strErrMsg) = False Then
-                        Environment.ExitCode = 2
+                        Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
@@ -337,14 +337,14 @@ Public Class frmExecuteFunction
                     ' An empty match is only reported after the loop, which never ran. It ends
                     ' with exit code 3.
                     If strRecords.Count = 0 Then
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New System.Exception(My.Resources.R107_TargetNotExist)
                     End If
 
                     ' After the For loop, i equals strRecords.Count, so the bar ends full. For
                     ' example, 5 records show 5 / 5.
                     Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), My.Resources.R115_Completed, strRecords.Count, i)
-                    Environment.ExitCode = 0
+                    Environment.ExitCode = PUB_EXIT_CODE.mSuccess
                     ' In interactive mode, Exit Sub skips the final close so the result stays on
                     ' screen. The Finally block still closes the device.
                     If mdlbooSilent = False Then
@@ -363,7 +363,7 @@ Public Class frmExecuteFunction
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
                                                      strTargetDevice, strWork, strErrMsg) = False Then
-                        Environment.ExitCode = 2
+                        Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
@@ -387,7 +387,7 @@ Public Class frmExecuteFunction
                         ' This is checked per record before any download. A missing local folder
                         ' stops the task with exit code 3.
                         If IO.Directory.Exists(strAddPath) = False Then
-                            Environment.ExitCode = 3
+                            Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                             Throw New Exception(My.Resources.R022_FolderNotFound)
                         End If
 
@@ -398,7 +398,7 @@ Public Class frmExecuteFunction
                             If mdlbooOverwrite = True Then
                                 IO.File.Delete(strTargetFile)
                             Else
-                                Environment.ExitCode = 4
+                                Environment.ExitCode = PUB_EXIT_CODE.mSameFileExistError
                                 Throw New Exception(My.Resources.R079_ExistSameFileName)
                             End If
                         End If
@@ -415,12 +415,12 @@ Public Class frmExecuteFunction
                     Next
 
                     If strRecords.Count = 0 Then
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New System.Exception(My.Resources.R107_TargetNotExist)
                     End If
 
                     Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), My.Resources.R115_Completed, strRecords.Count, i)
-                    Environment.ExitCode = 0
+                    Environment.ExitCode = PUB_EXIT_CODE.mSuccess
                     If mdlbooSilent = False Then
                         Me.Invoke(New mdlCompletedDelegate(AddressOf mdlCompleted))
                         Exit Sub
@@ -441,11 +441,11 @@ Public Class frmExecuteFunction
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
                                                      strTargetDevice, strWork, strErrMsg) = False Then
-                        Environment.ExitCode = 2
+                        Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
                     If IO.Directory.Exists(strAddPath) = False Then
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New Exception(My.Resources.R022_FolderNotFound)
                     End If
                     ' The local folder is checked above before listing. A pattern with no match
@@ -478,7 +478,7 @@ Public Class frmExecuteFunction
                                     Throw New System.Exception("MtpEx_RemoveObject:" & strErrMsg)
                                 End If
                             Else
-                                Environment.ExitCode = 4
+                                Environment.ExitCode = PUB_EXIT_CODE.mSameFileExistError
                                 Throw New Exception(My.Resources.R079_ExistSameFileName)
                             End If
                         End If
@@ -497,17 +497,17 @@ Public Class frmExecuteFunction
                                 Throw New Exception("MtpEx_UploadFile:" & strErrMsg)
                             End If
                         Else
-                            Environment.ExitCode = 3
+                            Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                             Throw New Exception("MtpEx_GetObjectId:" & strErrMsg)
                         End If
                     Next
 
                     If strRecords.Count = 0 Then
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New System.Exception(My.Resources.R107_TargetNotExist)
                     End If
                     Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), My.Resources.R115_Completed, strRecords.Count, i)
-                    Environment.ExitCode = 0
+                    Environment.ExitCode = PUB_EXIT_CODE.mSuccess
                     If mdlbooSilent = False Then
                         Me.Invoke(New mdlCompletedDelegate(AddressOf mdlCompleted))
                         Exit Sub
@@ -523,7 +523,7 @@ Public Class frmExecuteFunction
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
                                                      strTargetDevice, strWork, strErrMsg) = False Then
-                        Environment.ExitCode = 2
+                        Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
@@ -556,7 +556,7 @@ Public Class frmExecuteFunction
                                     Throw New System.Exception("MtpEx_RemoveObject:" & strErrMsg)
                                 End If
                             Else
-                                Environment.ExitCode = 4
+                                Environment.ExitCode = PUB_EXIT_CODE.mSameFileExistError
                                 Throw New Exception(My.Resources.R079_ExistSameFileName)
                             End If
                         End If
@@ -570,13 +570,13 @@ Public Class frmExecuteFunction
                     Next
 
                     If strRecords.Count = 0 Then
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New System.Exception(My.Resources.R107_TargetNotExist)
                     End If
                     Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles),
                               My.Resources.R115_Completed,
                               strRecords.Count, i)
-                    Environment.ExitCode = 0
+                    Environment.ExitCode = PUB_EXIT_CODE.mSuccess
                     If mdlbooSilent = False Then
                         Me.Invoke(New mdlCompletedDelegate(AddressOf mdlCompleted))
                         Exit Sub
@@ -592,7 +592,7 @@ Public Class frmExecuteFunction
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
                                                      strTargetDevice, strWork, strErrMsg) = False Then
-                        Environment.ExitCode = 2
+                        Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
@@ -623,11 +623,11 @@ Public Class frmExecuteFunction
                     Next
 
                     If strRecords.Count = 0 Then
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New System.Exception(My.Resources.R107_TargetNotExist)
                     End If
                     Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), My.Resources.R115_Completed, strRecords.Count, i)
-                    Environment.ExitCode = 0
+                    Environment.ExitCode = PUB_EXIT_CODE.mSuccess
                     If mdlbooSilent = False Then
                         Me.Invoke(New mdlCompletedDelegate(AddressOf mdlCompleted))
                         Exit Sub
@@ -643,7 +643,7 @@ Public Class frmExecuteFunction
                     strTargetDevice = mdlMain.pubTrimYen(Me.mdlstrDevicePath)
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
                                                      strTargetDevice, strWork, strErrMsg) = False Then
-                        Environment.ExitCode = 2
+                        Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
@@ -656,7 +656,7 @@ Public Class frmExecuteFunction
                                                       strObjId,
                                                       True,
                                                       strErrMsg) = True Then
-                        Environment.ExitCode = 4
+                        Environment.ExitCode = PUB_EXIT_CODE.mSameFileExistError
                         Throw New Exception(My.Resources.R079_ExistSameFileName)
                     End If
 
@@ -667,11 +667,11 @@ Public Class frmExecuteFunction
                             Throw New Exception("MtpEx_CreateFolder:" & strErrMsg)
                         End If
                     Else
-                        Environment.ExitCode = 3
+                        Environment.ExitCode = PUB_EXIT_CODE.mNotExistError
                         Throw New Exception("MtpEx_GetObjectId:" & strErrMsg)
                     End If
 
-                    Environment.ExitCode = 0
+                    Environment.ExitCode = PUB_EXIT_CODE.mSuccess
                     If mdlbooSilent = False Then
                         Me.Invoke(New mdlCompletedDelegate(AddressOf mdlCompleted))
                         Exit Sub
@@ -685,7 +685,7 @@ Public Class frmExecuteFunction
             ' -1 is used only while the abort flag is still set. Other failures keep the exit code
             ' set before the throw.
             If mdlbooAbort = True Then
-                Environment.ExitCode = -1
+                Environment.ExitCode = PUB_EXIT_CODE.mCancel
             End If
             If mdlbooSilent = False Then
                 Me.Invoke(New mdlMessageBoxExDelegate(AddressOf mdlMessageBoxEx),
