@@ -11,15 +11,15 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Module mdlSelvoNorLib
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_Initialize", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_Initialize", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlInitialize()
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_Finalize", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_Finalize", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlFinalize()
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_ClearStatus", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_ClearStatus", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlClearStatus()
     End Sub
     ''' <summary>
@@ -37,63 +37,63 @@ Module mdlSelvoNorLib
     ''' The native side writes its error text into the caller's StringBuilder. The StringBuilder
     ''' capacity sets how much text can come back.
     ''' </summary>
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_GetStatus", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_GetStatus", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Function mdlGetStatus(ByRef plngHResult As Long,
                           ByRef plngPos As ULong,
                           ByRef plngFileSize As ULong,
                           ByVal pstrErrorMessage As StringBuilder) As ENUM_STATE
     End Function
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_GetDevices", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_GetDevices", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlGetDevices(
         ByVal pstrOutputFile As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_OpenDevice", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_OpenDevice", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlOpenDevice(
         ByVal pstrDeviceId As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_CloseDevice", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_CloseDevice", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlCloseDevice()
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_GetObjects", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_GetObjects", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlGetObjects(
         ByVal pstrParentId As String,
         ByVal pstrOutputFile As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_DownloadFile", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_DownloadFile", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlDownloadFile(
         ByVal pstrObjectId As String,
         ByVal pstrDestPcFile As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_CreateFolder", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_CreateFolder", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlCreateFolder(
         ByVal pstrParentId As String,
         ByVal pstrName As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_RemoveObject", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_RemoveObject", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlRemoveObject(
         ByVal pstrObjectId As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_UploadFile", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_UploadFile", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlUploadFile(
         ByVal pstrParentId As String,
         ByVal pstrName As String,
         ByVal pstrSourcePcFile As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_RenameObject", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_RenameObject", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlRenameObject(
         ByVal pstrObjectId As String,
         ByVal pstrNewName As String)
     End Sub
 
-    <DllImport("SelvoNorLib.DLL", EntryPoint:="SelvoNor_Abort", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
+    <DllImport(DLL_PATH, EntryPoint:="SelvoNor_Abort", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)>
     Private Sub mdlAbort()
     End Sub
 
