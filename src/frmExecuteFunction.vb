@@ -276,7 +276,7 @@ Public Class frmExecuteFunction
         ' This is reset on each run, so a confirmed abort from an earlier run does not carry over.
         mdlbooAbortCommit = False
 
-        Dim strTargetDevice As String = ""
+        Dim strTargetFolder As String = ""
         Dim strTargetObj As String = ""
 
         Dim strSrcPath As String = ""
@@ -284,32 +284,32 @@ Public Class frmExecuteFunction
         Dim strAddPath As String = ""
         Dim strAddFile As String = ""
 
-        Dim strObjIds() As String
+        Dim strFields() As String
         Dim strRecords() As String
         Dim i As Integer
         Dim strTargetFile As String = ""
 
-        Dim strWork As String = ""
+        Dim strDeviceId As String = ""
         Dim strErrMsg As String = ""
         Dim strObjId As String = ""
-        Dim bytWork As Boolean = False
+        Dim booFolder As Boolean = False
         Try
             Select Case mdlstrMode
                 Case "GL" 'GetList
                     Me.Invoke(New mdlSetMessageDelegate(AddressOf mdlSetMessage), My.Resources.R202_GetListMessage)
 
-                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetDevice, strTargetObj)
+                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetFolder, strTargetObj)
                     ' An empty object part means every object in the folder.
                     If strTargetObj.Equals("") = True Then strTargetObj = "*"
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
-                                                     strTargetDevice, strWork, strErrMsg) = False Then
+                                                     strTargetFolder, strDeviceId, strErrMsg) = False Then
                         Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
                     strRecords = mdlSelvoNorLib.MtpEx_GetObjectRecords(Me.pubstrWorkFile,
-                                                                     strTargetDevice, strTargetObj, True, True, strErrMsg)
+                                                                     strTargetFolder, strTargetObj, True, True, strErrMsg)
 
                     ' The output file is created or truncated before the empty check below, so a
                     ' search with no match still leaves an empty file.
@@ -326,11 +326,11 @@ Public Class frmExecuteFunction
                             End If
                             ' Each record is tab separated. Field 0 is the object id and field 2
                             ' its name. At least three fields are needed, or indexing throws.
-                            strObjIds = Split(strRecords(i), vbTab)
+                            strFields = Split(strRecords(i), vbTab)
 
-                            Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strObjIds(2), strRecords.Count, i)
+                            Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strFields(2), strRecords.Count, i)
 
-                            sw.WriteLine(strObjIds(1) & vbTab & strObjIds(2))
+                            sw.WriteLine(strFields(1) & vbTab & strFields(2))
                         Next
                     End Using
 
@@ -357,18 +357,18 @@ Public Class frmExecuteFunction
                 Case "DL" 'DownLoad
                     Me.Invoke(New mdlSetMessageDelegate(AddressOf mdlSetMessage), My.Resources.R201_DownloadMessage)
 
-                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetDevice, strTargetObj)
+                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetFolder, strTargetObj)
                     If strTargetObj.Equals("") = True Then strTargetObj = "*"
                     mdlMain.pubDivFolderAndFile(Me.mdlstrAdditional, strAddPath, strAddFile)
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
-                                                     strTargetDevice, strWork, strErrMsg) = False Then
+                                                     strTargetFolder, strDeviceId, strErrMsg) = False Then
                         Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
                     strRecords = mdlSelvoNorLib.MtpEx_GetObjectRecords(Me.pubstrWorkFile,
-                                                                     strTargetDevice, strTargetObj, False, True, strErrMsg)
+                                                                     strTargetFolder, strTargetObj, False, True, strErrMsg)
 
                     For i = 0 To strRecords.Count - 1
                         If mdlbooAbort = True Then
@@ -379,10 +379,10 @@ Public Class frmExecuteFunction
                                 mdlbooAbort = False
                             End If
                         End If
-                        strObjIds = Split(strRecords(i), vbTab)
-                        strSrcPath = strTargetDevice & "\" & strObjIds(2)
-                        strTargetFile = strAddPath & "\" & mdlMain.pubGetDestName(strAddFile, strObjIds(2))
-                        Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strObjIds(2), strRecords.Count, i)
+                        strFields = Split(strRecords(i), vbTab)
+                        strSrcPath = strTargetFolder & "\" & strFields(2)
+                        strTargetFile = strAddPath & "\" & mdlMain.pubGetDestName(strAddFile, strFields(2))
+                        Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strFields(2), strRecords.Count, i)
 
                         ' This is checked per record before any download. A missing local folder
                         ' stops the task with exit code 3.
@@ -405,7 +405,7 @@ Public Class frmExecuteFunction
 
                         ' A confirmed abort during the transfer is only acted on after the call
                         ' returns.
-                        If mdlSelvoNorLib.MtpEx_DownloadFile(Me, strObjIds(0), strTargetFile, strErrMsg) = True Then
+                        If mdlSelvoNorLib.MtpEx_DownloadFile(Me, strFields(0), strTargetFile, strErrMsg) = True Then
                             If mdlbooAbort = True And mdlbooAbortCommit = True Then
                                 Throw New Exception(My.Resources.R116_Aborted)
                             End If
@@ -431,8 +431,8 @@ Public Class frmExecuteFunction
                 Case "UL" 'UpLoad
                     Me.Invoke(New mdlSetMessageDelegate(AddressOf mdlSetMessage), My.Resources.R203_UploadMessage)
 
-                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetDevice, strTargetObj)
-                    ' When no device name is given, this placeholder template is passed to
+                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetFolder, strTargetObj)
+                    ' When the device path ends in no name template, this one is passed to
                     ' pubGetDestName for each source file.
                     If strTargetObj.Equals("") = True Then strTargetObj = "<BASE_NAME>.<BASE_EXT>"
                     mdlMain.pubDivFolderAndFile(Me.mdlstrAdditional, strAddPath, strAddFile)
@@ -440,7 +440,7 @@ Public Class frmExecuteFunction
                     If strAddFile.Equals("") = True Then strAddFile = "*"
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
-                                                     strTargetDevice, strWork, strErrMsg) = False Then
+                                                     strTargetFolder, strDeviceId, strErrMsg) = False Then
                         Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
@@ -469,7 +469,7 @@ Public Class frmExecuteFunction
                         ' With overwrite on, an existing device object with the target name is
                         ' removed before the upload. A failed removal stops the task.
                         If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile,
-                                                          strTargetDevice & "\" & strTargetFile,
+                                                          strTargetFolder & "\" & strTargetFile,
                                                           strObjId,
                                                           True,
                                                           strErrMsg) = True Then
@@ -485,7 +485,7 @@ Public Class frmExecuteFunction
 
                         ' The parent folder's id is looked up again for each file and is the
                         ' destination of the upload. A failed lookup ends with exit code 3.
-                        If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile, strTargetDevice, strObjId, bytWork, strErrMsg) Then
+                        If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile, strTargetFolder, strObjId, booFolder, strErrMsg) Then
                             If mdlSelvoNorLib.MtpEx_UploadFile(Me, strObjId, strTargetFile, strSrcFile, strErrMsg) = True Then
                                 ' As in download, a confirmed abort during the transfer is acted
                                 ' on after the call returns; one not yet confirmed is asked before
@@ -518,17 +518,17 @@ Public Class frmExecuteFunction
                 Case "RN" 'ReName
                     Me.Invoke(New mdlSetMessageDelegate(AddressOf mdlSetMessage), My.Resources.R204_RenameMessage)
 
-                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetDevice, strTargetObj)
+                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetFolder, strTargetObj)
                     If strTargetObj.Equals("") = True Then strTargetObj = "*"
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
-                                                     strTargetDevice, strWork, strErrMsg) = False Then
+                                                     strTargetFolder, strDeviceId, strErrMsg) = False Then
                         Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
                     strRecords = mdlSelvoNorLib.MtpEx_GetObjectRecords(Me.pubstrWorkFile,
-                                                                     strTargetDevice, strTargetObj, False, True, strErrMsg)
+                                                                     strTargetFolder, strTargetObj, False, True, strErrMsg)
 
                     For i = 0 To strRecords.Count - 1
                         If mdlbooAbort = True Then
@@ -539,15 +539,15 @@ Public Class frmExecuteFunction
                                 mdlbooAbort = False
                             End If
                         End If
-                        strObjIds = Split(strRecords(i), vbTab)
+                        strFields = Split(strRecords(i), vbTab)
 
                         ' The new name comes from mdlstrAdditional applied to each matched name
                         ' through pubGetDestName.
-                        strTargetFile = mdlMain.pubGetDestName(Me.mdlstrAdditional, strObjIds(2))
+                        strTargetFile = mdlMain.pubGetDestName(Me.mdlstrAdditional, strFields(2))
                         Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strTargetFile, strRecords.Count, i)
 
                         If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile,
-                                                          strTargetDevice & "\" & strTargetFile,
+                                                          strTargetFolder & "\" & strTargetFile,
                                                           strObjId,
                                                           True,
                                                           strErrMsg) = True Then
@@ -563,7 +563,7 @@ Public Class frmExecuteFunction
 
                         ' The rename uses the matched object's own id from the record, not the id
                         ' found for the clashing name above.
-                        strObjId = strObjIds(0)
+                        strObjId = strFields(0)
                         If mdlSelvoNorLib.MtpEx_RenameObject(strObjId, strTargetFile, strErrMsg) = False Then
                             Throw New System.Exception("MtpEx_RenameObject:" & strErrMsg)
                         End If
@@ -587,17 +587,17 @@ Public Class frmExecuteFunction
                 Case "RM" 'ReMove
                     Me.Invoke(New mdlSetMessageDelegate(AddressOf mdlSetMessage), My.Resources.R205_RemoveMessage)
 
-                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetDevice, strTargetObj)
+                    mdlMain.pubDivFolderAndFile(Me.mdlstrDevicePath, strTargetFolder, strTargetObj)
                     If strTargetObj.Equals("") = True Then strTargetObj = "*"
 
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
-                                                     strTargetDevice, strWork, strErrMsg) = False Then
+                                                     strTargetFolder, strDeviceId, strErrMsg) = False Then
                         Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
 
                     strRecords = mdlSelvoNorLib.MtpEx_GetObjectRecords(Me.pubstrWorkFile,
-                                                                     strTargetDevice, strTargetObj, False, True, strErrMsg)
+                                                                     strTargetFolder, strTargetObj, False, True, strErrMsg)
 
                     For i = 0 To strRecords.Count - 1
                         If mdlbooAbort = True Then
@@ -608,10 +608,10 @@ Public Class frmExecuteFunction
                                 mdlbooAbort = False
                             End If
                         End If
-                        strObjIds = Split(strRecords(i), vbTab)
+                        strFields = Split(strRecords(i), vbTab)
 
-                        strObjId = strObjIds(0)
-                        strTargetFile = strObjIds(2)
+                        strObjId = strFields(0)
+                        strTargetFile = strFields(2)
                         Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strTargetFile, strRecords.Count, i)
 
                         ' Each matched object is removed with no per-item prompt. The only
@@ -640,9 +640,9 @@ Public Class frmExecuteFunction
 
                     ' Create folder treats the whole device path as the parent folder and
                     ' mdlstrAdditional as the new folder name.
-                    strTargetDevice = mdlMain.pubTrimYen(Me.mdlstrDevicePath)
+                    strTargetFolder = mdlMain.pubTrimYen(Me.mdlstrDevicePath)
                     If mdlSelvoNorLib.MtpEx_OpenDevice(Me.pubstrWorkFile,
-                                                     strTargetDevice, strWork, strErrMsg) = False Then
+                                                     strTargetFolder, strDeviceId, strErrMsg) = False Then
                         Environment.ExitCode = PUB_EXIT_CODE.mOpenError
                         Throw New Exception("MtpEx_OpenDevice:" & strErrMsg)
                     End If
@@ -652,7 +652,7 @@ Public Class frmExecuteFunction
                     ' Create folder has no overwrite. An existing object with that name always
                     ' ends with exit code 4.
                     If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile,
-                                                      strTargetDevice & "\" & Me.mdlstrAdditional,
+                                                      strTargetFolder & "\" & Me.mdlstrAdditional,
                                                       strObjId,
                                                       True,
                                                       strErrMsg) = True Then
@@ -660,7 +660,7 @@ Public Class frmExecuteFunction
                         Throw New Exception(My.Resources.R079_ExistSameFileName)
                     End If
 
-                    If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile, strTargetDevice, strObjId, bytWork, strErrMsg) Then
+                    If mdlSelvoNorLib.MtpEx_GetObjectId(Me.pubstrWorkFile, strTargetFolder, strObjId, booFolder, strErrMsg) Then
                         If mdlSelvoNorLib.MtpEx_CreateFolder(strObjId, Me.mdlstrAdditional, strErrMsg) = True Then
                             Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), Me.mdlstrAdditional, 1, 1)
                         Else
