@@ -214,7 +214,7 @@ Public Class frmExecuteFunction
     ''' powers of ten. The value is scaled by the same factor.
     ''' </summary>
     Public Sub mdlSetProgressBytes(ByVal plngMax As ULong, ByVal plngValue As ULong)
-        Dim lngMagnification As Integer = 1
+        Dim intMagnification As Integer = 1
         Dim lngDenominator As ULong = 0
         With pgbBytes
             .SuspendLayout()
@@ -227,14 +227,14 @@ Public Class frmExecuteFunction
                     intDenominator = CInt(lngDenominator)
                     Exit Do
                 Catch ex As Exception
-                    lngMagnification = lngMagnification * 10
-                    lngDenominator = CULng(plngMax \ lngMagnification)
+                    intMagnification = intMagnification * 10
+                    lngDenominator = CULng(plngMax \ intMagnification)
                 End Try
             Loop
             ' With a factor of 10, a value of 1,234,567,890 becomes 123,456,789 against a maximum
             ' of 500,000,000.
-            plngMax = CULng(plngMax \ lngMagnification)
-            lngDenominator = CULng(plngValue \ lngMagnification)
+            plngMax = CULng(plngMax \ intMagnification)
+            lngDenominator = CULng(plngValue \ intMagnification)
             If plngValue = 0 Then
                 .Minimum = 0
                 .Value = 0
