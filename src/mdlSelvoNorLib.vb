@@ -375,7 +375,7 @@ Module mdlSelvoNorLib
     'ワイルドカード合致処理
     Private Function mdlPatternIsMatch(ByVal pstrPattern As String, ByVal pstrValue As String) As Boolean
         Dim regex As Regex
-        regex = New Regex(mdlGetMachingString(pstrPattern))
+        regex = New Regex(mdlGetMatchingString(pstrPattern))
 
         Return regex.IsMatch(pstrValue)
 
@@ -385,7 +385,7 @@ Module mdlSelvoNorLib
     ''' "*" matches any run of characters. Example: "IMG_*.jp?" becomes "^IMG_.*\.jp.$". Matching is
     ''' case-sensitive.
     ''' </summary>
-    Private Function mdlGetMachingString(ByVal pstrPattern As String) As String
+    Private Function mdlGetMatchingString(ByVal pstrPattern As String) As String
         Dim strRet As String = ""
         Dim strLetter As String = ""
         strRet = "^"
