@@ -27,7 +27,7 @@ Public Module mdlMain
         Dim mstrMode As String = ""
         Dim mstrDevicePath As String = ""
         Dim mstrAdditional As String = ""
-        Dim mbooSilent As Boolean = False
+        Dim mbooInteractive As Boolean = False
         Dim mbooVisible As Boolean = False
         Dim mbooAbortable As Boolean = False
         Dim mbooOverwrite As Boolean = False
@@ -196,7 +196,7 @@ Public Module mdlMain
                     ' /M also turns on visibility, so it works without /P.
                     If mstrParameter.Substring(0, 2).ToUpper.Equals("/M") Then
                         mbooVisible = True
-                        mbooSilent = True
+                        mbooInteractive = True
                         Exit For
                     End If
                 End If
@@ -236,7 +236,7 @@ Public Module mdlMain
             mfrmExecuteFunction.mdlbooVisible = mbooVisible
             mfrmExecuteFunction.mdlbooAbortable = mbooAbortable
             ' The form receives the inverted flag: True unless /M was given.
-            mfrmExecuteFunction.mdlbooSilent = Not mbooSilent
+            mfrmExecuteFunction.mdlbooSilent = Not mbooInteractive
             mfrmExecuteFunction.mdlbooOverwrite = mbooOverwrite
             mfrmExecuteFunction.mdlStart()
 
