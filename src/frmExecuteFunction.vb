@@ -279,7 +279,6 @@ Public Class frmExecuteFunction
         Dim strTargetFolder As String = ""
         Dim strTargetObj As String = ""
 
-        Dim strSrcPath As String = ""
         Dim strSrcFile As String = ""
         Dim strAddPath As String = ""
         Dim strAddFile As String = ""
@@ -380,7 +379,6 @@ Public Class frmExecuteFunction
                             End If
                         End If
                         strFields = Split(strRecords(i), vbTab)
-                        strSrcPath = strTargetFolder & "\" & strFields(2)
                         strTargetFile = strAddPath & "\" & mdlMain.pubGetDestName(strAddFile, strFields(2))
                         Me.Invoke(New mdlSetProgressFilesDelegate(AddressOf mdlSetProgressFiles), strFields(2), strRecords.Count, i)
 

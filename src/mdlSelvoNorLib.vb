@@ -269,7 +269,7 @@ Module mdlSelvoNorLib
                         If objRecord(2).Equals(objPathList(i)) Then
                             strParentId = objRecord(0)
                             If i = objPathList.Count - 1 AndAlso objRecord(1).Equals("FOLDER") Then
-                                booFound = objRecord(1).Equals("FOLDER")
+                                booFound = True
                             End If
                             ' Only the first child with a matching name is used.
                             Exit Do
@@ -374,10 +374,7 @@ Module mdlSelvoNorLib
     End Function
     'ワイルドカード合致処理
     Private Function mdlPatternIsMatch(ByVal pstrPattern As String, ByVal pstrValue As String) As Boolean
-        Dim regex As Regex
-        regex = New Regex(mdlGetMatchingString(pstrPattern))
-
-        Return regex.IsMatch(pstrValue)
+        Return Regex.IsMatch(pstrValue, mdlGetMatchingString(pstrPattern))
 
     End Function
     ''' <summary>
