@@ -246,7 +246,7 @@ Module mdlSelvoNorLib
         Dim lngTotalBytes As ULong = 0
         Dim enmState As ENUM_STATE
         Dim lngHResult As Long
-        Dim booFound As Boolean = False
+        Dim booFolder As Boolean = False
 
 
         'PATHから対象のFolder/FileのObjectIdを特定する
@@ -269,7 +269,7 @@ Module mdlSelvoNorLib
                         If objRecord(2).Equals(objPathList(i)) Then
                             strParentId = objRecord(0)
                             If i = objPathList.Count - 1 AndAlso objRecord(1).Equals("FOLDER") Then
-                                booFound = True
+                                booFolder = True
                             End If
                             ' Only the first child with a matching name is used.
                             Exit Do
@@ -288,7 +288,7 @@ Module mdlSelvoNorLib
         Next
 
         pstrObjectId = strParentId
-        pbooFolder = booFound
+        pbooFolder = booFolder
         Return True
 
     End Function
